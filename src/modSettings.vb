@@ -20,9 +20,9 @@ Module modSettings
         If myControl.Controls.Count > 0 Then
             Dim i As Integer
             For i = 0 To myControl.Controls.Count - 1
-                ' Every control name in the whole tree must be unique, because Hashtable.Add
-                ' throws on a duplicate key.
-                myHashes.Add(myControl.Controls.Item(i).Name, myControl.Controls(i))
+                ' A name that repeats, such as the empty name of unnamed controls, keeps the last
+                ' control, which is the one whose value SaveControls writes last.
+                myHashes(myControl.Controls.Item(i).Name) = myControl.Controls(i)
                 ' Passing False keeps nested controls in the same table instead of clearing it.
                 BuildHashTable(myControl.Controls(i), False)
 
@@ -61,7 +61,7 @@ Module modSettings
                 myName = LInput(FileNo)
                 ' An unknown name gives Nothing, which SetProperty ignores.
                 myControl = myHashes(myName)
-                myProp = LInput(FileNo)
+                myProp = LInput(FileNo).Replace("%0D", vbCr).Replace("%0A", vbLf).Replace("%25", "%")
                 SetProperty(myControl, myProp)
             Catch Ex As Exception
                 ' The file is closed here because the exception skips the FClose in LoadSettings.
@@ -88,6 +88,9 @@ Module modSettings
                             RSet(Ctl.name, Ctl.text)
                     End Select
                 Catch Ex As Exception
+                    ' A failed write must not pass for a saved file; close it, as LoadControls does.
+                    FClose(FileNo)
+                    Throw New Exception(Ex.Message)
                 End Try
                 SaveControls(me1.Controls(i))
             Next
@@ -116,9 +119,10 @@ Module modSettings
     End Sub
 
     Private Sub RSet(ByVal Key As String, ByVal Value As String)
-        ' Each key and each value takes one line, in the order LoadControls reads them back.
+        ' Each key and each value takes one line, in the order LoadControls reads them back; line
+        ' breaks in a value are written as %0D and %0A, and % as %25.
         Print(FileNo, Key & vbCrLf)
-        Print(FileNo, Value & vbCrLf)
+        Print(FileNo, Value.Replace("%", "%25").Replace(vbCr, "%0D").Replace(vbLf, "%0A") & vbCrLf)
     End Sub
 
     Function FOpen(ByVal [File] As String, Optional ByVal Mode As OpenMode = OpenMode.Input) As Integer

@@ -11,6 +11,9 @@ Public Class SettingsTests
         pnl.Controls.Add(lbl)
         frm.Controls.Add(pnl)
         frm.Controls.Add(New TextBox With {.Name = "txt", .Text = "skipped"})
+        ' Controls made at run time often have no name, so names repeat.
+        frm.Controls.Add(New Panel)
+        frm.Controls.Add(New Panel)
 
         SaveSettings(frm, File)
         Assert.Equal({"rtb", "secret", "lbl", "caption"}, IO.File.ReadAllLines(File))
@@ -19,6 +22,12 @@ Public Class SettingsTests
         LoadSettings(frm, File)
         Assert.Equal("secret", rtb.Text)
         Assert.Equal("new caption", lbl.Text)
+
+        rtb.Text = "two" & vbLf & "lines, 100%0A"
+        SaveSettings(frm, File)
+        rtb.Text = "other"
+        LoadSettings(frm, File)
+        Assert.Equal("two" & vbLf & "lines, 100%0A", rtb.Text)
         IO.File.Delete(File)
     End Sub
 
