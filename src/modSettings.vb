@@ -13,7 +13,6 @@ Module modSettings
             myHashes.Clear()
         End If
 
-        Dim Cntl As New Control
         If myControl Is Nothing Then Exit Sub
         If myControl.Controls Is Nothing Then Exit Sub
 
